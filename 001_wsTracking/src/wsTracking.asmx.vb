@@ -12,7 +12,7 @@ Imports bc_Magento.Inv_X_Mat
 Public Class wsTracking
     Inherits System.Web.Services.WebService
 
-    Dim olog As New bc_Tracking.Cl_EscribeLog
+    Dim olog As New bc_SqlCompac.Cl_EscribeLog
     Dim oInventario As New bc_Magento.cl_Inventario
     Dim Inventario As New bc_Magento.Inventario
 

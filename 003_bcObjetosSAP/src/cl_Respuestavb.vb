@@ -1,0 +1,2 @@
+Public Class cl_Respuestavb
+End Class
