@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="wsTracking.asmx.vb" Class="wsTracking.wsTracking" %>
