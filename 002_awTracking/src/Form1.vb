@@ -27,13 +27,15 @@ Public Class Form1
             ' Fill appends into the same table, so it is emptied first to avoid duplicate rows on
             ' each reload.
             dtParamSAP.Clear()
-            dgvSAP.DataSource = bdsParamSAP
             daParamSAP = New SqlCeDataAdapter("SELECT * FROM tbl_parametrosSAP", oConsultas.ConectaBD.ConnectionString)
             ' Ties the builder to the new adapter so the Save button can call Update on it.
             cmbParamSAP = New SqlCeCommandBuilder(daParamSAP)
 
             daParamSAP.Fill(dtParamSAP)
             bdsParamSAP.DataSource = dtParamSAP
+            ' Bound once the source has its columns: Mono's grid makes no columns for a source
+            ' that gets them later.
+            dgvSAP.DataSource = bdsParamSAP
             dgvSAP.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
 
             cnSqlCE.Close()
@@ -45,6 +47,8 @@ Public Class Form1
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         Try
 
+            ' Ends the grid's pending row edit, which Mono's grid does not do when it loses focus.
+            bdsParamSAP.EndEdit()
             ' Runs the INSERT, UPDATE and DELETE commands the builder made from the SELECT. If
             ' this throws, the reload is skipped and the unsaved edits stay in the grid.
             daParamSAP.Update(CType(bdsParamSAP.DataSource, DataTable))

@@ -72,6 +72,8 @@ namespace System.Data.SqlServerCe
             set { base.CommandText = ToSqlite(value); }
         }
 
+        protected override DbParameter CreateDbParameter() => new SqlCeParameter();
+
         // The date part of DATEDIFF and the type of CONVERT become strings; + beside a string
         // literal joins strings, as || does in SQLite.
         static string ToSqlite(string sql)
@@ -82,6 +84,12 @@ namespace System.Data.SqlServerCe
             sql = Regex.Replace(sql, @"\+(\s*')", "||$1");
             return Regex.Replace(sql, @"('\s*)\+", "$1||");
         }
+    }
+
+    // SqliteParameter drops SourceVersion, which the builder's WHERE clause needs for the original values.
+    public class SqlCeParameter : SqliteParameter
+    {
+        public override DataRowVersion SourceVersion { get; set; } = DataRowVersion.Current;
     }
 
     public class SqlCeDataAdapter : DbDataAdapter
@@ -118,7 +126,9 @@ namespace System.Data.SqlServerCe
 
         public SqlCeCommandBuilder(SqlCeDataAdapter adapter) : this() { DataAdapter = adapter; }
 
-        protected override void ApplyParameterInfo(DbParameter parameter, DataRow row, StatementType statementType, bool whereClause) { }
+        // The builder sets Size 0, on which SQLite would cut every string to nothing: -1 keeps it whole.
+        protected override void ApplyParameterInfo(DbParameter parameter, DataRow row, StatementType statementType, bool whereClause)
+            => parameter.Size = -1;
 
         protected override string GetParameterName(int parameterOrdinal) => "@p" + parameterOrdinal;
 
