@@ -23,7 +23,7 @@ CREATE TABLE Tbl_ParametrosSqlServer (
     CadenaEdix NVARCHAR(400),
     PaqueteDeRegistros INT
 );
-INSERT INTO Tbl_ParametrosSqlServer VALUES (3600, 60, 'Data Source=localhost;Initial Catalog=Edix;User ID=edix;Password=;Encrypt=False', 100);
+INSERT INTO Tbl_ParametrosSqlServer VALUES (3600, 60, 'Data Source=127.0.0.1,1433;Initial Catalog=Edix;User ID=edix;Password=;Encrypt=False', 100);
 
 CREATE TABLE tbl_Corridas (
     UltimaCorrida DATETIME,
