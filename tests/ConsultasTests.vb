@@ -25,7 +25,8 @@ Public Class ConsultasTests
         Ejecuta("UPDATE tbl_Corridas SET UltimaCorrida = @p0", Today.AddMinutes(-1).ToString("yyyy-MM-dd HH:mm:ss"))
         Assert.True(oConsultas.ConsultarDias())
         Assert.False(oConsultas.ConsultarMinutos())
-        ' 1441 minute marks crossed is past the day; 1440 is not.
+        ' 1441 minute marks crossed is past the day; 1440 is not. Both are read within one minute.
+        If Now.Second > 55 Then Threading.Thread.Sleep(5000)
         Ejecuta("UPDATE tbl_Corridas SET UltimaCorrida = @p0", Now.AddMinutes(-1441).ToString("yyyy-MM-dd HH:mm:ss"))
         Assert.True(oConsultas.ConsultarMinutos())
         Ejecuta("UPDATE tbl_Corridas SET UltimaCorrida = @p0", Now.AddMinutes(-1440).ToString("yyyy-MM-dd HH:mm:ss"))
