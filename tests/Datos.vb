@@ -9,6 +9,7 @@ Imports System.Data.SqlServerCe
 Module Datos
     Public ReadOnly Base As String = AppDomain.CurrentDomain.BaseDirectory
     Public ReadOnly ArchivoLog As String = Base & "Errores.log"
+    Public Const ColumnasStock As String = "MATNR,LABST,MEINH,UMREZ,UMREN,LAENG,BREIT,HOEHE,NTGEW,LABST2"
 
     Sub NuevaBase()
         Dim archivo As String = Base & "bd_OrdenInventario.sdf"

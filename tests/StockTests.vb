@@ -2,7 +2,6 @@ Imports bc_ObjetosSAP
 Imports bc_SqlCompac
 
 Public Class StockTests
-    Const Columnas As String = "MATNR,LABST,MEINH,UMREZ,UMREN,LAENG,BREIT,HOEHE,NTGEW,LABST2"
 
     Public Sub New()
         NuevaBase()
@@ -38,7 +37,7 @@ Public Class StockTests
 
     <Fact>
     Public Sub InventarioPorMaterial_LeeSAPODaUnRenglonVacio()
-        DatosSAP("Z_RFC_STOCK_XMATERIALTL", "I_STOCKS", Columnas,
+        DatosSAP("Z_RFC_STOCK_XMATERIALTL", "I_STOCKS", ColumnasStock,
                  {"618348", "301", "PZA", "1", "1", "11.1", "11.2", "11.3", "11.4", "300"},
                  {"618348", "102", "INN", "2", "2", "22.1", "22.2", "22.3", "22.4", "100"},
                  {"618349", "7", "PZA", "1", "1", "1", "1", "1", "1", "7"})

@@ -1,7 +1,6 @@
 Imports System.Security.Cryptography
 
 Public Class WebServiceTests
-    Const Columnas As String = "MATNR,LABST,MEINH,UMREZ,UMREN,LAENG,BREIT,HOEHE,NTGEW,LABST2"
     ReadOnly oServicio As New wsTracking.wsTracking
     ReadOnly cClave As String
 
@@ -43,7 +42,7 @@ Public Class WebServiceTests
 
     <Fact>
     Public Sub InventarioCompleto_UnaEntradaPorMaterial()
-        DatosSAP("Z_RFC_STOCK_TIENDAENLINEA", "I_STOCKS", Columnas,
+        DatosSAP("Z_RFC_STOCK_TIENDAENLINEA", "I_STOCKS", ColumnasStock,
                  {"000000000000618348", "301", "PZA", "1", "1", "11.1", "11.2", "11.3", "11.4", "300"},
                  {"000000000000618349", "0", "ST", "1", "1", "1", "2", "3", "4", "0"},
                  {"000000000000618348", "102", "INN", "2", "2", "22.1", "22.2", "22.3", "22.4", "100"})
@@ -57,7 +56,7 @@ Public Class WebServiceTests
 
     <Fact>
     Public Sub InventarioPorMaterial_SinExistenciaLoDice()
-        DatosSAP("Z_RFC_STOCK_XMATERIALTL", "I_STOCKS", Columnas,
+        DatosSAP("Z_RFC_STOCK_XMATERIALTL", "I_STOCKS", ColumnasStock,
                  {"618348", "301", "PZA", "1", "1", "11.1", "11.2", "11.3", "11.4", "300"},
                  {"618348", "102", "INN", "2", "2", "22.1", "22.2", "22.3", "22.4", "100"},
                  {"618349", "0", "PZA", "1", "1", "1", "1", "1", "1", "0"})
