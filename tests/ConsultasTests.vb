@@ -66,5 +66,15 @@ Public Class ConsultasTests
         Assert.Equal(2, lineas.Length)
         Assert.Matches("^\d\d-\d\d-\d{4} \d\d:\d\d:\d\d -> primera$", lineas(0))
         Assert.Equal("segunda", lineas(1))
+
+        ' A folder in the log's place makes every write fail; the calls still return.
+        File.Delete(ArchivoLog)
+        Directory.CreateDirectory(ArchivoLog)
+        Try
+            oLog.Escribirlog("tercera")
+            oLog.Mensaje("cuarta")
+        Finally
+            Directory.Delete(ArchivoLog)
+        End Try
     End Sub
 End Class

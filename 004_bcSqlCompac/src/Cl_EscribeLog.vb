@@ -29,8 +29,9 @@ Public Class Cl_EscribeLog
                 objWriter.Close()
             End If
         Catch ex As Exception
-            Dim oLogs As New Cl_EscribeLog
-            oLogs.Escribirlog(ex.Message & " : ObtenCadena : ObtenCadena")
+            ' The log itself cannot be written, so the error goes to the trace listeners rather
+            ' than back into this method, which would fail again without end.
+            Trace.WriteLine(ex.Message & " : ObtenCadena : ObtenCadena")
         End Try
 
     End Sub

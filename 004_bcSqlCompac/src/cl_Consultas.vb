@@ -28,6 +28,7 @@ Public Class cl_Consultas
     Public Function ObtenParametrosServicio() As bc_SqlCompac.cl_Consultas
         Dim cn As New SqlCeConnection
         Dim objParametros As New cl_Consultas
+        Dim dtCadena As New SqlConnection
         cn = ConectaBD()
         Try
             cn.Open()
@@ -48,7 +49,6 @@ Public Class cl_Consultas
 
             ' This must run after the compact file is read, because CadenaEdix is the connection
             ' string for this SQL Server.
-            Dim dtCadena As New SqlConnection
             dtCadena.ConnectionString = objParametros.CadenaSQL
             dtCadena.Open()
 
@@ -70,6 +70,9 @@ Public Class cl_Consultas
         Catch ex As Exception
             oLogs.Escribirlog(ex.Message & "-cl_Consultas-ObtenParametrosServicio")
             Return Nothing
+        Finally
+            cn.Close()
+            dtCadena.Close()
         End Try
     End Function
 
@@ -97,6 +100,8 @@ Public Class cl_Consultas
             End If
         Catch ex As Exception
             oLogs.Escribirlog(ex.Message & "-cl_Consultas-ConsultarFechaHora")
+        Finally
+            cn.Close()
         End Try
 
     End Function
@@ -125,6 +130,8 @@ Public Class cl_Consultas
             End If
         Catch ex As Exception
             oLogs.Escribirlog(ex.Message & "-cl_Consultas-ConsultarFechaHora")
+        Finally
+            cn.Close()
         End Try
 
     End Function
@@ -150,6 +157,8 @@ Public Class cl_Consultas
             End If
         Catch ex As Exception
             oLogs.Escribirlog(ex.Message & "-cl_Consultas-HoraProgramada")
+        Finally
+            cn.Close()
         End Try
 
     End Function
@@ -177,6 +186,8 @@ Public Class cl_Consultas
             End If
         Catch ex As Exception
             oLogs.Escribirlog(ex.Message & "-cl_Consultas-ObtenClaveDeEstado")
+        Finally
+            cn.Close()
         End Try
 
     End Function
@@ -203,6 +214,8 @@ Public Class cl_Consultas
             End If
         Catch ex As Exception
             oLogs.Escribirlog(ex.Message & "-cl_Consultas-MetodoDePago")
+        Finally
+            cn.Close()
         End Try
     End Function
 
@@ -228,6 +241,8 @@ Public Class cl_Consultas
             End If
         Catch ex As Exception
             oLogs.Escribirlog(ex.Message & "-cl_Consultas-UsoFDI")
+        Finally
+            cn.Close()
         End Try
     End Function
 
@@ -253,10 +268,12 @@ Public Class cl_Consultas
             Dim adaptador As New SqlCeDataAdapter(cmd)
             cmd.ExecuteNonQuery()
             cn.Close()
-
+            Return True
 
         Catch ex As Exception
             oLogs.Escribirlog(ex.Message & "-cl_Consultas-ActualizaFechaCorrida")
+        Finally
+            cn.Close()
         End Try
 
     End Function
@@ -281,6 +298,8 @@ Public Class cl_Consultas
             End If
         Catch ex As Exception
             oLogs.Escribirlog(ex.Message & "-cl_Consultas-ObtenParametrosEdix")
+        Finally
+            cn.Close()
         End Try
 
     End Function
@@ -327,6 +346,8 @@ Public Class cl_Consultas
             End If
         Catch ex As Exception
             oLogs.Escribirlog(ex.Message & "-cl_Consultas-ObtenClavePaisSAP")
+        Finally
+            cn.Close()
         End Try
 
     End Function
@@ -334,7 +355,7 @@ Public Class cl_Consultas
 
     ''' <summary>
     ''' Sorting by Metodo puts STOCK in row 0 and TOKEN in row 1. If only one of them exists,
-    ''' reading row 1 throws, and the error is logged and Nothing returned.
+    ''' Nothing is returned.
     ''' </summary>
     Public Function urls() As String
 
@@ -350,7 +371,7 @@ Public Class cl_Consultas
             dtaParametros.Fill(DtParametros)
             cn.Close()
 
-            If DtParametros.Rows.Count > 0 Then
+            If DtParametros.Rows.Count > 1 Then
                 Return "URL para Token : " & DtParametros(1)(0).ToString() & Chr(13) & Chr(10) &
                     "URL para Inventario: " & DtParametros(0)(0).ToString()
 
@@ -359,6 +380,8 @@ Public Class cl_Consultas
             End If
         Catch ex As Exception
             oLogs.Escribirlog(ex.Message & "-cl_Consultas-ObtenParametrosEdix")
+        Finally
+            cn.Close()
         End Try
 
     End Function
@@ -388,6 +411,8 @@ Public Class cl_Consultas
             End If
         Catch ex As Exception
             oLogs.Escribirlog(ex.Message & "-cl_Consultas-ObtenParametrosEdix")
+        Finally
+            cn.Close()
         End Try
 
     End Function
@@ -414,6 +439,8 @@ Public Class cl_Consultas
             End If
         Catch ex As Exception
             oLogs.Escribirlog(ex.Message & "-cl_Consultas-ObtenParametrosEdix")
+        Finally
+            cn.Close()
         End Try
 
     End Function
@@ -440,6 +467,8 @@ Public Class cl_Consultas
             End If
         Catch ex As Exception
             oLogs.Escribirlog(ex.Message & "-cl_Consultas-ObtenClavePaisSAP")
+        Finally
+            cn.Close()
         End Try
     End Function
 End Class
