@@ -52,6 +52,8 @@ Public Class WebServiceTests
         Assert.Equal({"618348", "618349"}, oInventario.Inventario.Select(Function(i) i.sku))
         Assert.Equal("300", oInventario.Inventario(0).qty)
         Assert.StartsWith("{""unit"":{""length"":11.1, ""width"":11.2, ""height"":11.3, ""weight"":11.4, ""qtyPair"":1, ""stock"":1},""inner"":{""length"":22.1,", oInventario.Inventario(0).packing_type)
+        File.Delete(Path.Combine(Base, "SAP", "Z_RFC_STOCK_TIENDAENLINEA.xml"))
+        Assert.Equal("error", oServicio.InventarioCompleto(cClave).Mensaje)
     End Sub
 
     <Fact>

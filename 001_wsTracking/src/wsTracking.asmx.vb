@@ -49,6 +49,9 @@ Public Class wsTracking
 
         Catch ex As Exception
             olog.Escribirlog(ex.Message & " : wsTracking : Tracking")
+            oTracking.Periodo = Nothing
+            oTracking.cError = "error"
+            Return oTracking
         End Try
 
     End Function
@@ -65,7 +68,8 @@ Public Class wsTracking
         Try
             If oDescrifrar.Desencriptar(cClave) Then
                 oInventario.Inventario = oInventarioCompleto.ConsumeZ_RFC_MATER_STOCK_ECOMMER()
-                oInventario.Mensaje = "correcto"
+                ' The SAP call gives Nothing when it fails, which is an error and not an answer.
+                oInventario.Mensaje = If(oInventario.Inventario Is Nothing, "error", "correcto")
             Else
                 oInventario.Inventario = Nothing
                 oInventario.Mensaje = "Permiso denegado"
