@@ -5,7 +5,8 @@ Imports bc_SqlCompac
 Public Class Form1Tests
     Public Sub New()
         NuevaBase()
-        File.WriteAllText(ArchivoLog, "")
+        ' No error logged yet, so there is no Errores.log when the window opens.
+        File.Delete(ArchivoLog)
     End Sub
 
     Shared Function Control(Of T As Control)(form As Form, nombre As String) As T

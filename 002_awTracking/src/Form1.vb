@@ -15,7 +15,8 @@ Public Class Form1
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         CargaDataGrids()
 
-        RichTextBox1.LoadFile(AppDomain.CurrentDomain.BaseDirectory & "Errores.log", RichTextBoxStreamType.PlainText)
+        ' The log is made by the first error, so until then there is nothing to show.
+        If File.Exists(AppDomain.CurrentDomain.BaseDirectory & "Errores.log") Then RichTextBox1.LoadFile(AppDomain.CurrentDomain.BaseDirectory & "Errores.log", RichTextBoxStreamType.PlainText)
     End Sub
     Public Sub CargaDataGrids()
         Dim cnSqlCE As New SqlCeConnection
@@ -41,6 +42,8 @@ Public Class Form1
             cnSqlCE.Close()
         Catch ex As Exception
             oLogs.Escribirlog(ex.Message & "Form1CargaDataGrids")
+        Finally
+            cnSqlCE.Close()
         End Try
     End Sub
 
