@@ -26,13 +26,17 @@ Public Class StockTests
         Dim tabla As DataTable = New cl_ObjetrosSQL().DevuelveDataTable()
         tabla.Rows.Add("1", 0, "ST", 1, 1, 1.5D, 2D, 3D, 4D, 0)
         tabla.Rows.Add("2", 5, "INN", 6, 6, 1D, 1D, 1D, 1D, 5)
+        tabla.Rows.Add("3", 7, "PZA", 1, 1, 1D, 1D, 1D, 1D, 7)
+        tabla.Rows.Add("3", 7, "ST", 1, 1, 1D, 1D, 1D, 1D, 7)
         Dim inventario = New cl_Z_RFC_STOCK_TIENDAENLINEA().ObtenInventario(tabla)
 
-        ' The ST unit without stock pairs 0; material 2 has no unit, so its entry stops half made.
-        Assert.Equal(2, inventario.Length)
-        Assert.Null(inventario(1).packing_type)
+        ' The ST unit without stock pairs 0; material 2 has no unit and 3 has two, so theirs is zeros.
+        Assert.Equal({"1", "2", "3"}, inventario.Select(Function(i) i.sku))
         Assert.StartsWith("{""unit"":{""length"":1.5, ""width"":2, ""height"":3, ""weight"":4, ""qtyPair"":0, ""stock"":1},", inventario(0).packing_type)
-        Assert.Equal("0", inventario(0).qty)
+        Assert.Equal({"0", "0", "7"}, inventario.Select(Function(i) i.qty))
+        Const SinUnidad As String = "{""unit"":{""length"":0, ""width"":0, ""height"":0, ""weight"":0, ""qtyPair"":0, ""stock"":0},"
+        Assert.StartsWith(SinUnidad, inventario(1).packing_type)
+        Assert.StartsWith(SinUnidad, inventario(2).packing_type)
     End Sub
 
     <Fact>

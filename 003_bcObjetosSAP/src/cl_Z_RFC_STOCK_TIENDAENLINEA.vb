@@ -116,7 +116,7 @@ Public Class cl_Z_RFC_STOCK_TIENDAENLINEA
                             unit = "{""unit"":{""length"":" & foundRowsPZA(0)("LAENG").ToString & ", ""width"":" & foundRowsPZA(0)("BREIT").ToString & ", ""height"":" & foundRowsPZA(0)("HOEHE").ToString & ", ""weight"":" & foundRowsPZA(0)("NTGEW").ToString & ", ""qtyPair"":0, ""stock"":" & foundRowsPZA(0)("UMREZ").ToString & "},"
                         End If
                     Case Else
-                        unit = "{""unit"":{""length"":0, ""width"":0, ""height"":, ""weight"":, ""qtyPair"":0, ""stock"":0},"
+                        unit = "{""unit"":{""length"":0, ""width"":0, ""height"":0, ""weight"":0, ""qtyPair"":0, ""stock"":0},"
                 End Select
                 Dim inner As String
                 ' A level is filled only when exactly one row matches. No match or duplicate rows
@@ -146,9 +146,8 @@ Public Class cl_Z_RFC_STOCK_TIENDAENLINEA
                 ReDim Preserve Inventario(renglon)
                 Inventario(renglon) = New cl_Inventario
                 Inventario(renglon).sku = dtInorder(temporal).Item("MATNR").ToString
-                ' This reads the first PZA/ST row. A material without one throws here, and the
-                ' catch returns the entries built so far.
-                Inventario(renglon).qty = foundRowsPZA(0)("LABST2").ToString
+                ' This reads the first PZA/ST row. A material without one has no stock to sell.
+                Inventario(renglon).qty = If(foundRowsPZA.Length > 0, foundRowsPZA(0)("LABST2").ToString, "0")
                 ' The unit opens the outer brace and the pallet closes it with "}}". Inner and
                 ' master end with a comma, so the order must stay unit, inner, master, pallet.
                 Inventario(renglon).packing_type = unit & inner & master & pallet
