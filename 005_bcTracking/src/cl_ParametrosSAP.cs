@@ -162,6 +162,10 @@ namespace bc_Tracking
                 oLogs.Escribirlog(ex.Message + " - cl_ParametrosSAP - oObtenRfcConfigParameters");
                 return null;
             }
+            finally
+            {
+                con.Close();
+            }
         }
     }
 }
