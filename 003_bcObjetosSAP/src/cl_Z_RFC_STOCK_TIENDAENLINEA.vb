@@ -13,14 +13,11 @@ Public Class cl_Z_RFC_STOCK_TIENDAENLINEA
     Public Function ConsumeZ_RFC_MATER_STOCK_ECOMMER() As cl_Inventario()
         Dim osql As New cl_ObjetrosSQL
         Dim DtInventario As Data.DataTable
-        Dim oResulRFC() As cl_Respuestavb
         Dim oParaSAP As New bc_Tracking.cl_ParametrosSAP
         Dim _oParameters As New RfcConfigParameters
 
         oLogs.Escribirlog("Proceso Z_RFC_MATER_STOCK_ECOMMER")
 
-
-        DtInventario = New Data.DataTable
 
         ' Items below are set by column name, so this table must already have MATNR, LABST, LRMEI,
         ' UMREZ, UMREN, LAENG, BREIT, HOEHE, NTGEW and LABST2.
@@ -42,17 +39,17 @@ Public Class cl_Z_RFC_STOCK_TIENDAENLINEA
                 ' The round trip through CInt drops leading zeros, so "000000000000012345" becomes
                 ' "12345". A non-numeric material, or one beyond Int32 range, throws and the whole
                 ' call returns Nothing.
-                newRenglon.Item("MATNR") = CStr(CInt((Stocks(contados).GetValue("MATNR"))))
-                newRenglon.Item("LABST") = CInt((Stocks(contados).GetValue("LABST")))
+                newRenglon.Item("MATNR") = CStr(CInt(Stocks(contados).GetValue("MATNR")))
+                newRenglon.Item("LABST") = CInt(Stocks(contados).GetValue("LABST"))
                 ' SAP's MEINH is stored under LRMEI, which is the name ObtenInventario filters on.
-                newRenglon.Item("LRMEI") = CStr((Stocks(contados).GetValue("MEINH")))
-                newRenglon.Item("UMREZ") = CStr((Stocks(contados).GetValue("UMREZ")))
-                newRenglon.Item("UMREN") = CStr((Stocks(contados).GetValue("UMREN")))
-                newRenglon.Item("LAENG") = Convert.ToDecimal((Stocks(contados).GetValue("LAENG")))
-                newRenglon.Item("BREIT") = Convert.ToDecimal((Stocks(contados).GetValue("BREIT")))
-                newRenglon.Item("HOEHE") = Convert.ToDecimal((Stocks(contados).GetValue("HOEHE")))
-                newRenglon.Item("NTGEW") = Convert.ToDecimal((Stocks(contados).GetValue("NTGEW")))
-                newRenglon.Item("LABST2") = CInt((Stocks(contados).GetValue("LABST2")))
+                newRenglon.Item("LRMEI") = CStr(Stocks(contados).GetValue("MEINH"))
+                newRenglon.Item("UMREZ") = CStr(Stocks(contados).GetValue("UMREZ"))
+                newRenglon.Item("UMREN") = CStr(Stocks(contados).GetValue("UMREN"))
+                newRenglon.Item("LAENG") = Convert.ToDecimal(Stocks(contados).GetValue("LAENG"))
+                newRenglon.Item("BREIT") = Convert.ToDecimal(Stocks(contados).GetValue("BREIT"))
+                newRenglon.Item("HOEHE") = Convert.ToDecimal(Stocks(contados).GetValue("HOEHE"))
+                newRenglon.Item("NTGEW") = Convert.ToDecimal(Stocks(contados).GetValue("NTGEW"))
+                newRenglon.Item("LABST2") = CInt(Stocks(contados).GetValue("LABST2"))
 
                 DtInventario.Rows.Add(newRenglon)
             Next
@@ -76,13 +73,6 @@ Public Class cl_Z_RFC_STOCK_TIENDAENLINEA
     ''' pallet (TRM) rows.
     ''' </summary>
     Public Function ObtenInventario(dtInventario As Data.DataTable) As cl_Inventario()
-        Dim obj As New cl_Z_RFC_STOCK_TIENDAENLINEA
-        Dim oOII As New cl_Z_RFC_STOCK_TIENDAENLINEA
-        Dim osql As New cl_ObjetrosSQL
-        Dim dtConsulta As New Data.DataTable
-        Dim oConsultas As New cl_Consultas
-        Dim oParaSAP As New bc_Tracking.cl_ParametrosSAP
-        Dim oPacking_Type As New bc_Magento.cl_packing_type
         Dim Inventario() As cl_Inventario
 
         Try
@@ -191,8 +181,6 @@ Public Class cl_Z_RFC_STOCK_TIENDAENLINEA
         oLogs.Escribirlog("Proceso InventarioPorMaterial")
 
 
-        DtInventario = New Data.DataTable
-
         DtInventario = osql.DevuelveDataTable
 
         Try
@@ -214,16 +202,16 @@ Public Class cl_Z_RFC_STOCK_TIENDAENLINEA
                     aPedidosTemp(contados) = New Inventario_X_Material()
                     ' CInt drops leading zeros here too, and a non-numeric material throws into
                     ' the catch.
-                    aPedidosTemp(contados).MATNR = CInt((Stocks(contados).GetValue("MATNR")))
-                    aPedidosTemp(contados).LABST = CInt((Stocks(contados).GetValue("LABST")))
-                    aPedidosTemp(contados).LRMEI = CStr((Stocks(contados).GetValue("MEINH")))
-                    aPedidosTemp(contados).UMREZ = CStr((Stocks(contados).GetValue("UMREZ")))
-                    aPedidosTemp(contados).UMREN = CStr((Stocks(contados).GetValue("UMREN")))
-                    aPedidosTemp(contados).LAENG = Convert.ToDecimal((Stocks(contados).GetValue("LAENG")))
-                    aPedidosTemp(contados).BREIT = Convert.ToDecimal((Stocks(contados).GetValue("BREIT")))
-                    aPedidosTemp(contados).HOEHE = Convert.ToDecimal((Stocks(contados).GetValue("HOEHE")))
-                    aPedidosTemp(contados).NTGEW = Convert.ToDecimal((Stocks(contados).GetValue("NTGEW")))
-                    aPedidosTemp(contados).LABST2 = CInt((Stocks(contados).GetValue("LABST2")))
+                    aPedidosTemp(contados).MATNR = CInt(Stocks(contados).GetValue("MATNR"))
+                    aPedidosTemp(contados).LABST = CInt(Stocks(contados).GetValue("LABST"))
+                    aPedidosTemp(contados).LRMEI = CStr(Stocks(contados).GetValue("MEINH"))
+                    aPedidosTemp(contados).UMREZ = CStr(Stocks(contados).GetValue("UMREZ"))
+                    aPedidosTemp(contados).UMREN = CStr(Stocks(contados).GetValue("UMREN"))
+                    aPedidosTemp(contados).LAENG = Convert.ToDecimal(Stocks(contados).GetValue("LAENG"))
+                    aPedidosTemp(contados).BREIT = Convert.ToDecimal(Stocks(contados).GetValue("BREIT"))
+                    aPedidosTemp(contados).HOEHE = Convert.ToDecimal(Stocks(contados).GetValue("HOEHE"))
+                    aPedidosTemp(contados).NTGEW = Convert.ToDecimal(Stocks(contados).GetValue("NTGEW"))
+                    aPedidosTemp(contados).LABST2 = CInt(Stocks(contados).GetValue("LABST2"))
 
                 Next
             Else

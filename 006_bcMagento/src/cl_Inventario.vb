@@ -38,6 +38,3 @@ Public Class Inv_X_Mat
     Public Property InvXMat As Inventario_X_Material()
     Public Property Mensaje As String
 End Class
-
-Public Class cl_packing_type
-End Class

@@ -1,2 +1,0 @@
-Public Class cl_Respuestavb
-End Class
