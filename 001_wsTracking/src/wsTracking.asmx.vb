@@ -13,8 +13,6 @@ Public Class wsTracking
     Inherits System.Web.Services.WebService
 
     Dim olog As New bc_SqlCompac.Cl_EscribeLog
-    Dim oInventario As New bc_Magento.cl_Inventario
-    Dim Inventario As New bc_Magento.Inventario
 
     <WebMethod()> _
     Public Function HelloWorld() As String
@@ -60,11 +58,8 @@ Public Class wsTracking
     <WebMethod()> _
     Public Function InventarioCompleto(ByVal cClave As String) As bc_Magento.Inventario
         Dim oInventarioCompleto As New bc_ObjetosSAP.cl_Z_RFC_STOCK_TIENDAENLINEA
-        ' This local hides the class field of the same name, which has a different type.
         Dim oInventario As New bc_Magento.Inventario
         Dim oDescrifrar As New bc_Tracking.Descrifrar
-        Dim ocl_Inventarios() As bc_Magento.cl_Inventario
-        Dim cuenta As String
         Try
             If oDescrifrar.Desencriptar(cClave) Then
                 oInventario.Inventario = oInventarioCompleto.ConsumeZ_RFC_MATER_STOCK_ECOMMER()
@@ -91,8 +86,6 @@ Public Class wsTracking
     Public Function InventarioPorMaterial(ByVal cMaterial As String, ByVal cClave As String) As bc_Magento.Inv_X_Mat
         Dim oInvXMat As New bc_ObjetosSAP.cl_Z_RFC_STOCK_TIENDAENLINEA
         Dim oDescrifrar As New bc_Tracking.Descrifrar
-        Dim ocl_Inventarios() As bc_Magento.cl_Inventario
-        Dim cuenta As String
         Dim oInventario As New bc_Magento.Inv_X_Mat
         Try
             If oDescrifrar.Desencriptar(cClave) Then
