@@ -41,7 +41,6 @@ Public Class Cl_EscribeLog
     ''' </summary>
     Sub Mensaje(ByVal strLinea As String)
         Try
-            strLinea = strLinea
             ' Verifica si existe el archivo de Log
             If File.Exists(AppDomain.CurrentDomain.BaseDirectory & "Errores.log") = True Then
                 Dim objWriter As StreamWriter

@@ -28,7 +28,7 @@ Public Class cl_Consultas
     Public Function ObtenParametrosServicio() As bc_SqlCompac.cl_Consultas
         Dim cn As New SqlCeConnection
         Dim objParametros As New cl_Consultas
-        Dim dtCadena As New SqlConnection
+        Dim cnCadena As New SqlConnection
         cn = ConectaBD()
         Try
             cn.Open()
@@ -49,14 +49,14 @@ Public Class cl_Consultas
 
             ' This must run after the compact file is read, because CadenaEdix is the connection
             ' string for this SQL Server.
-            dtCadena.ConnectionString = objParametros.CadenaSQL
-            dtCadena.Open()
+            cnCadena.ConnectionString = objParametros.CadenaSQL
+            cnCadena.Open()
 
             Dim DtCadena1 As New DataTable
             Dim dtaCadena As New SqlDataAdapter
-            dtaCadena = New SqlDataAdapter("SELECT * FROM Tbl_Magento", dtCadena)
+            dtaCadena = New SqlDataAdapter("SELECT * FROM Tbl_Magento", cnCadena)
             dtaCadena.Fill(DtCadena1)
-            dtCadena.Close()
+            cnCadena.Close()
 
             ' Tbl_Magento needs at least one row; an empty table throws and the method returns
             ' Nothing.
@@ -72,7 +72,7 @@ Public Class cl_Consultas
             Return Nothing
         Finally
             cn.Close()
-            dtCadena.Close()
+            cnCadena.Close()
         End Try
     End Function
 
@@ -167,7 +167,7 @@ Public Class cl_Consultas
     ''' The column is upper-cased but the argument is not, so only upper-case input can match.
     ''' Nothing becomes "", no match gives "DF", and an error returns Nothing.
     ''' </summary>
-    Public Function ObtenClaveDeEstado(ByVal sEatado As String) As String
+    Public Function ObtenClaveDeEstado(ByVal sEstado As String) As String
 
         Dim cn As New SqlCeConnection
         cn = ConectaBD()
@@ -176,7 +176,7 @@ Public Class cl_Consultas
             Dim DtClaves As New DataTable
             Dim dtaClaves As New SqlCeDataAdapter
             dtaClaves = New SqlCeDataAdapter("select * from tbl_ClavesDeEstado where UPPER(Estado) =  @Estado", cn)
-            dtaClaves.SelectCommand.Parameters.AddWithValue("@Estado", If(sEatado, ""))
+            dtaClaves.SelectCommand.Parameters.AddWithValue("@Estado", If(sEstado, ""))
             dtaClaves.Fill(DtClaves)
             cn.Close()
             If DtClaves.Rows.Count > 0 Then
@@ -262,10 +262,9 @@ Public Class cl_Consultas
             cmd.Connection = cn
             cmd.CommandType = CommandType.Text
             cmd.CommandText = "UPDATE TBL_CORRIDAS SET UltimaCorrida = @UltimaCorrida"
-            cmd.Parameters.AddWithValue("@UltimaCorrida", Now.ToString("yyyy-MM-dd").ToString & " " & strHoras)
+            cmd.Parameters.AddWithValue("@UltimaCorrida", Now.ToString("yyyy-MM-dd") & " " & strHoras)
 
             cn.Open()
-            Dim adaptador As New SqlCeDataAdapter(cmd)
             cmd.ExecuteNonQuery()
             cn.Close()
             Return True
@@ -372,7 +371,7 @@ Public Class cl_Consultas
             cn.Close()
 
             If DtParametros.Rows.Count > 1 Then
-                Return "URL para Token : " & DtParametros(1)(0).ToString() & Chr(13) & Chr(10) &
+                Return "URL para Token : " & DtParametros(1)(0).ToString() & vbCrLf &
                     "URL para Inventario: " & DtParametros(0)(0).ToString()
 
             Else
