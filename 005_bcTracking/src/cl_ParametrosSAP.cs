@@ -2,43 +2,26 @@ using SAP.Middleware.Connector;
 using System;
 using System.Data;
 using System.Data.SqlServerCe;
-using System.Diagnostics;
-using System.Linq;
 using Microsoft.VisualBasic.CompilerServices;
-using bc_Tracking;
 
 namespace bc_Tracking
 {
     public class cl_ParametrosSAP
     {
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private string _UsuarioForceSales;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private string _PasswordForceSales;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private string _Token;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private int _Periodicidad;
         // SAP Connection
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private string _NAME;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private string _ASHOST;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private string _SYSNR;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private string _SYSID;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private string _USER;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private string _PASSWD;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private string _CLIENT;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private string _LANG;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private string _POOL_SIZE;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private string _IDLE_TIMEOUT;
         private cl_Consultas oConsultas;
         private Cl_EscribeLog oLogs;
@@ -127,32 +110,28 @@ namespace bc_Tracking
         public RfcConfigParameters oObtenRfcConfigParameters()
         {
             // parametros por defecto del SAP RFC
-            cl_ParametrosSAP oParams = new cl_ParametrosSAP();
             RfcConfigParameters parameters = new RfcConfigParameters();
             // conecta a BD en CE
             cl_Consultas clConsultas = new cl_Consultas();
-            SqlCeConnection con = new SqlCeConnection();
-            con = clConsultas.ConectaBD();
+            SqlCeConnection con = clConsultas.ConectaBD();
             try
             {
                 con.Open();
-                SqlCeDataAdapter SqlSel;
                 DataTable TablaSql = new DataTable();
-                SqlSel = new SqlCeDataAdapter();
-                SqlSel = new SqlCeDataAdapter("SELECT * FROM tbl_ParametrosSAP", con);
+                SqlCeDataAdapter SqlSel = new SqlCeDataAdapter("SELECT * FROM tbl_ParametrosSAP", con);
                 SqlSel.Fill(TablaSql);
                 if (TablaSql.Rows.Count > 0)
                 {
-                    parameters.Add("NAME", Conversions.ToString(TablaSql.AsEnumerable().ElementAtOrDefault(0)["NAME"]));
-                    parameters.Add("ASHOST", Conversions.ToString(TablaSql.AsEnumerable().ElementAtOrDefault(0)["ASHOST"]));
-                    parameters.Add("SYSNR", Conversions.ToString(TablaSql.AsEnumerable().ElementAtOrDefault(0)["SYSNR"]));
-                    parameters.Add("SYSID", Conversions.ToString(TablaSql.AsEnumerable().ElementAtOrDefault(0)["SYSID"]));
-                    parameters.Add("USER", Conversions.ToString(TablaSql.AsEnumerable().ElementAtOrDefault(0)["USER"]));
-                    parameters.Add("PASSWD", Conversions.ToString(TablaSql.AsEnumerable().ElementAtOrDefault(0)["PASSWD"]));
-                    parameters.Add("CLIENT", Conversions.ToString(TablaSql.AsEnumerable().ElementAtOrDefault(0)["CLIENT"]));
-                    parameters.Add("LANG", Conversions.ToString(TablaSql.AsEnumerable().ElementAtOrDefault(0)["LANG"]));
-                    parameters.Add("POOL_SIZE", Conversions.ToString(TablaSql.AsEnumerable().ElementAtOrDefault(0)["POOL_SIZE"]));
-                    parameters.Add("IDLE_TIMEOUT", Conversions.ToString(TablaSql.AsEnumerable().ElementAtOrDefault(0)["IDLE_TIMEOUT"]));
+                    parameters.Add("NAME", Conversions.ToString(TablaSql.Rows[0]["NAME"]));
+                    parameters.Add("ASHOST", Conversions.ToString(TablaSql.Rows[0]["ASHOST"]));
+                    parameters.Add("SYSNR", Conversions.ToString(TablaSql.Rows[0]["SYSNR"]));
+                    parameters.Add("SYSID", Conversions.ToString(TablaSql.Rows[0]["SYSID"]));
+                    parameters.Add("USER", Conversions.ToString(TablaSql.Rows[0]["USER"]));
+                    parameters.Add("PASSWD", Conversions.ToString(TablaSql.Rows[0]["PASSWD"]));
+                    parameters.Add("CLIENT", Conversions.ToString(TablaSql.Rows[0]["CLIENT"]));
+                    parameters.Add("LANG", Conversions.ToString(TablaSql.Rows[0]["LANG"]));
+                    parameters.Add("POOL_SIZE", Conversions.ToString(TablaSql.Rows[0]["POOL_SIZE"]));
+                    parameters.Add("IDLE_TIMEOUT", Conversions.ToString(TablaSql.Rows[0]["IDLE_TIMEOUT"]));
                 }
                 con.Close();
                 return parameters;
